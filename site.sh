@@ -13,7 +13,7 @@ fastcgi-mono-server4 /applications=/:$run/src /socket=tcp:127.0.0.1:9000 > $run/
 fastcgi=$!
 trap 'kill $fastcgi; nginx -p $run -c "$PWD/nginx.conf" -s stop' EXIT
 nginx -p $run -c "$PWD/nginx.conf"
-until curl -sf -o /dev/null http://127.0.0.1:8080/images/ico32_alert.png; do sleep 1; done
+for _ in {1..120}; do curl -sf -o /dev/null http://127.0.0.1:8080/images/ico32_alert.png && break; sleep 1; done
 if [ "$1" = test ]; then
     dotnet test tests
 else
