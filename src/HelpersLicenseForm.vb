@@ -302,7 +302,7 @@ Public Class HelpersLicenseForm
 
         ''' <summary>
         ''' Puts the icon and text into the given cells and registers a startup script that places
-        ''' the alert div below the anchor element. Success statuses also get the "ERROR [n]"
+        ''' the alert div below the anchor element. Only error statuses get the "ERROR [n]"
         ''' prefix.
         ''' </summary>
         Public Shared Sub ShowMessage(responseStatus As ResponseStatus, _
@@ -386,7 +386,7 @@ Public Class HelpersLicenseForm
             If s_msg = "" Then
                 s_msg = Replace(System.Enum.GetName(GetType(ResponseStatus), responseStatus), "_", " ")
             End If
-            s_msg = String.Format("ERROR [{0}] {1}", CType(responseStatus, Integer), s_msg)
+            If responseStatus < 9001 Then s_msg = String.Format("ERROR [{0}] {1}", CType(responseStatus, Integer), s_msg)
 
             ImgAlert_src = URLs.Images.Info
             ' Statuses below 9001 count as errors: they get the alert icon and a log entry.

@@ -20,7 +20,7 @@ Public Class MessagesTests
 
         HelpersLicenseForm.Messages.ShowMessage(status, New HelpersLicenseForm.RequestUrlParams(HttpContext.Current.Request, 1033), td_alert_image, td_alert_message, "div_alert", "td_alertAnchor")
 
-        Assert.Equal(String.Format("ERROR [{0}] {1}", CInt(status), text), td_alert_message.InnerHtml)
+        Assert.Equal(If(status < 9001, String.Format("ERROR [{0}] {1}", CInt(status), text), text), td_alert_message.InnerHtml)
         Assert.Equal(image, CType(td_alert_image.Controls(0), UI.WebControls.Image).ImageUrl)
         Assert.True(page.ClientScript.IsStartupScriptRegistered(page.GetType, "key_js_license_ShowMessage"))
         Assert.Equal(logRows, CInt(TestSite.Query("SELECT COUNT(*) FROM LicenseErrorLog WHERE Status = " & CInt(status))))
