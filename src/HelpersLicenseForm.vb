@@ -25,9 +25,7 @@ Public Class HelpersLicenseForm
     ''' reported. On failure the page form is replaced by an alert and the error is logged.
     ''' </summary>
     Public Shared Function CheckQueryString(lic As HelpersAutoprov.XLicense.Lic, request As RequestUrlParams, div_footer As HtmlControls.HtmlGenericControl) As Boolean
-        ' This starts at the enum's zero value, which must be NotSet for the final comparison to
-        ' report success.
-        Dim err_code As ResponseStatus = CType(Nothing, ResponseStatus)
+        Dim err_code As ResponseStatus = ResponseStatus.NotSet
         Dim alert_err_message As String
         Dim p As Page
 
