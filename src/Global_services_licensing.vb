@@ -31,7 +31,6 @@ Public Class Global_services_licensing
             If inpStream Is Nothing OrElse inpStream.Length = 0 Then
                 AddException(allShopLicenses.Exception, "Empty request data http input stream")
             End If
-            zip = Nothing
             Try
                 zip = HelpersObnorelPublic.InOut.StreamToByteArray(inpStream, inpStream.Length)
                 If zip Is Nothing OrElse zip.Length = 0 Then
@@ -69,9 +68,9 @@ Public Class Global_services_licensing
 
                 ' Single quotes are doubled so each key can sit inside a quoted SQL string literal
                 ' in the IN list.
-                Dim idx As ArrayList = New ArrayList(licencecodes.Select(Function(x) Replace(x.LicenseKey, "'", "''")).ToArray)
+                Dim licenseKeys As ArrayList = New ArrayList(licencecodes.Select(Function(x) Replace(x.LicenseKey, "'", "''")).ToArray)
 
-                Dim where As String = String.Format("LicenseKey IN ({0})", HelpersObnorelPublic.Common.ArrayToString(idx, ",", "'", "'"))
+                Dim where As String = String.Format("LicenseKey IN ({0})", HelpersObnorelPublic.Common.ArrayToString(licenseKeys, ",", "'", "'"))
 
                 Dim dtLic = HelpersObnorelPublic.SQL2.SELECT_FROM_TABLE(HelpersAutoprov.DB.GetTableName(AutoprovConsts.dbTables.LicensesCodesPhoneIDs), where, "")
 
