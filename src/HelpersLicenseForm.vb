@@ -365,15 +365,11 @@ Public Class HelpersLicenseForm
                 Case ResponseStatus.ResponseSuccess_PR_NoExistingPhone _
                     , ResponseStatus.ResponseSuccess_PR_PhoneExists _
                     , ResponseStatus.ResponseSuccess_PR_PhoneReplaced
-                    'all cases successful registrations
-
                     s_msg = HelpersAutoprov.Helpers.Resources.GetString(res, False, "pa_Phone_registeration_succeeded")
 
                 ' Both deregistration outcomes share one success text.
                 Case ResponseStatus.ResponseSuccess_PDR_NoUsableLicenseFound _
                     , ResponseStatus.ResponseSuccess_PDR_LicenseMarkedToDelete
-                    'all cases successful de registrations
-
                     s_msg = HelpersAutoprov.Helpers.Resources.GetString(res, False, "pa_Phone_deregisteration_succeeded")
 
             End Select
@@ -384,12 +380,12 @@ Public Class HelpersLicenseForm
             If s_msg = "" Then
                 s_msg = Replace(System.Enum.GetName(GetType(ResponseStatus), responseStatus), "_", " ")
             End If
-            If responseStatus < 9001 Then s_msg = String.Format("ERROR [{0}] {1}", CType(responseStatus, Integer), s_msg)
+            If responseStatus < ResponseStatus.ResponseSuccess_PR_NoExistingPhone Then s_msg = String.Format("ERROR [{0}] {1}", CType(responseStatus, Integer), s_msg)
 
             ImgAlert_src = URLs.Images.Info
-            ' Statuses below 9001 count as errors: they get the alert icon and a log entry.
-            ' Statuses of 9001 and above show the info icon and are not logged.
-            If responseStatus < 9001 Then
+            ' Statuses below the first success status count as errors: they get the alert icon and a
+            ' log entry. Success statuses show the info icon and are not logged.
+            If responseStatus < ResponseStatus.ResponseSuccess_PR_NoExistingPhone Then
                 ImgAlert_src = URLs.Images.Alert
                 Queries2.NinjaLicensing.AddLicenseErrorLog(responseStatus, request.scheme.GUID, request.CuNr, request.LicenseKey, request.LicID, request.BrandID)
             End If
