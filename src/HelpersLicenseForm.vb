@@ -227,12 +227,12 @@ Public Class HelpersLicenseForm
 
                     ' Only non-empty dash-separated parts that don't start with "[" are kept. For
                     ' example, "7107-[X]-123--4" becomes "7107-123-4".
-                    Dim csp = Split(Me.CuNr, "-")
-                    Dim AL As New ArrayList
-                    For i As Integer = 0 To csp.Length - 1
-                        If csp(i) > "" AndAlso Not csp(i).StartsWith("[") Then AL.Add(csp(i))
+                    Dim customerNumberParts = Split(Me.CuNr, "-")
+                    Dim keptParts As New ArrayList
+                    For i As Integer = 0 To customerNumberParts.Length - 1
+                        If customerNumberParts(i) > "" AndAlso Not customerNumberParts(i).StartsWith("[") Then keptParts.Add(customerNumberParts(i))
                     Next
-                    Me.CuNr = Common.ArrayToString(AL, "-")
+                    Me.CuNr = Common.ArrayToString(keptParts, "-")
                 End If
             End If
             ' Only the two window names are accepted, case-insensitively. Anything else stays
