@@ -380,12 +380,13 @@ Public Class HelpersLicenseForm
             If s_msg = "" Then
                 s_msg = Replace(System.Enum.GetName(GetType(ResponseStatus), responseStatus), "_", " ")
             End If
-            If responseStatus < ResponseStatus.ResponseSuccess_PR_NoExistingPhone Then s_msg = String.Format("ERROR [{0}] {1}", CType(responseStatus, Integer), s_msg)
 
             ImgAlert_src = URLs.Images.Info
-            ' Statuses below the first success status count as errors: they get the alert icon and a
-            ' log entry. Success statuses show the info icon and are not logged.
+            ' Statuses below the first success status count as errors: they get the "ERROR [n]"
+            ' prefix, the alert icon and a log entry. Success statuses show the info icon and are
+            ' not logged.
             If responseStatus < ResponseStatus.ResponseSuccess_PR_NoExistingPhone Then
+                s_msg = String.Format("ERROR [{0}] {1}", CType(responseStatus, Integer), s_msg)
                 ImgAlert_src = URLs.Images.Alert
                 Queries2.NinjaLicensing.AddLicenseErrorLog(responseStatus, request.scheme.GUID, request.CuNr, request.LicenseKey, request.LicID, request.BrandID)
             End If
